@@ -1,0 +1,6 @@
+CREATE TABLE azienda (
+    CodiceAzienda INTEGER PRIMARY KEY,
+    RagioneSociale TEXT,
+    Indirizzo TEXT,
+    Comune TEXT
+);
