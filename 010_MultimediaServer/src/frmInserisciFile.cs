@@ -238,20 +238,8 @@ namespace MultimediaServer
 					// setta il path del file
 					txtPathFile.Text = file.FileName;
 					//estrae il nome del file e la sua estensione
-					string matchPattern = "\\.";
-					// The pattern holds two characters, backslash and dot, so the path splits on
-					// both. "c:\Shared Files\foto.jpg" gives "c:", "Shared Files", "foto" and
-					// "jpg", so the type is "jpg" and the name "foto.jpg". With "a.b.jpg" the name
-					// becomes "b.jpg".
-					char[] tmpMatchPattern = matchPattern.ToCharArray() ;
-					string tmpInputString = txtPathFile.Text ;
-					string [] splittedString = null;
-					// esegue l'esplicitazione tramite i caratteri '\' e '.'
-					splittedString = tmpInputString.Split(tmpMatchPattern) ;
-					// setta i valori
-					int count = splittedString.Length;
-					txtTipoFile.Text = splittedString[count-1];
-					txtNomeFile.Text = splittedString[count-2] + "." + splittedString[count-1];
+					txtTipoFile.Text = Path.GetExtension(file.FileName).TrimStart('.');
+					txtNomeFile.Text = Path.GetFileName(file.FileName);
 					// chiude lo stream
 					myStream.Close();
 				}
@@ -331,8 +319,8 @@ namespace MultimediaServer
 			sqlCommand.Parameters.Add( new SqlParameter("@p_nomeFile",SqlDbType.VarChar, 255));
 			sqlCommand.Parameters.Add( new SqlParameter("@p_path",SqlDbType.VarChar, 1000));
 			sqlCommand.Parameters.Add( new SqlParameter("@p_tipoFile",SqlDbType.VarChar, 10));
-			sqlCommand.Parameters.Add( new SqlParameter("@p_imageObject",SqlDbType.Image, 16));
-			sqlCommand.Parameters.Add( new SqlParameter("@p_textObject",SqlDbType.Text, 16));
+			sqlCommand.Parameters.Add( new SqlParameter("@p_imageObject",SqlDbType.Image));
+			sqlCommand.Parameters.Add( new SqlParameter("@p_textObject",SqlDbType.Text));
 			sqlCommand.Parameters.Add( new SqlParameter("@p_isImmagine",SqlDbType.Bit, 1));
 			sqlCommand.Connection = m_connessione;
 			sqlCommand.Parameters["@p_nomeFile"].Value = this.txtNomeFile.Text;
@@ -347,7 +335,7 @@ namespace MultimediaServer
 			else
 			{
 				sqlCommand.Parameters["@p_imageObject"].Value = null;
-				sqlCommand.Parameters["@p_textObject"].Value = bMedia;
+				sqlCommand.Parameters["@p_textObject"].Value = System.Text.Encoding.Default.GetString(bMedia);
 				sqlCommand.Parameters["@p_isImmagine"].Value = 0;
 			}
 

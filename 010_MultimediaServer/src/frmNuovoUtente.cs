@@ -24,8 +24,8 @@ namespace MultimediaServer
 		private System.Windows.Forms.Button btnAssociaPalmare;
 
 		/// <summary>
-		/// Starts as NON_SALVATO and becomes SALVATO once the stored procedure has executed without
-		/// throwing. It then blocks a second save and enables device linking.
+		/// Starts as NON_SALVATO and becomes SALVATO once the stored procedure has saved the user
+		/// (return value 0). It then blocks a second save and enables device linking.
 		/// </summary>
 		private STATI m_statoForm=STATI.NON_SALVATO;
 		public STATI STATOFORM{get{return m_statoForm;}}
@@ -93,7 +93,7 @@ namespace MultimediaServer
 			// 
 			// txtCognomeUtente
 			// 
-			this.txtCognomeUtente.Location = new System.Drawing.Point(128, 104);
+			this.txtCognomeUtente.Location = new System.Drawing.Point(128, 64);
 			this.txtCognomeUtente.Name = "txtCognomeUtente";
 			this.txtCognomeUtente.Size = new System.Drawing.Size(112, 20);
 			this.txtCognomeUtente.TabIndex = 2;
@@ -117,7 +117,7 @@ namespace MultimediaServer
 			// 
 			// txtUserId
 			// 
-			this.txtUserId.Location = new System.Drawing.Point(128, 64);
+			this.txtUserId.Location = new System.Drawing.Point(128, 104);
 			this.txtUserId.Name = "txtUserId";
 			this.txtUserId.Size = new System.Drawing.Size(112, 20);
 			this.txtUserId.TabIndex = 5;
@@ -251,7 +251,6 @@ namespace MultimediaServer
 				{
 					m_connessione.Open();
 					comando.ExecuteNonQuery();
-					m_statoForm=STATI.SALVATO;
 					MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 					ok=true;
 				}
@@ -287,6 +286,7 @@ namespace MultimediaServer
 				{
 					// Stores the code of the new user for the device screen.
 					m_codUtente=(int)comando.Parameters["@p_codUtente"].Value;
+					m_statoForm=STATI.SALVATO;
 				}
 			}
 		}

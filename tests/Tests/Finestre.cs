@@ -18,18 +18,42 @@ namespace Tests
             return parent.Controls.OfType<T>().First(c => c.Text == text);
         }
 
+        // The text box on the same row as the label.
+        public static TextBox Accanto(Form form, string label)
+        {
+            Label l = Control<Label>(form, label);
+            return form.Controls.OfType<TextBox>().Single(t => Math.Abs(t.Top - l.Top) <= 8);
+        }
+
         // Clicks the button and gives back the texts of the message boxes it opened, each closed
-        // with its default button.
-        public static List<string> Clicca(Form form, string button)
+        // with its default button; any other window it opens is handed to "dialogo", or else
+        // closed and given back by its title.
+        public static List<string> Clicca(Form form, string button, Action<Form> dialogo = null)
         {
             var messaggi = new List<string>();
+            var viste = Application.OpenForms.Cast<Form>().ToList();
             var timer = new Timer { Interval = 50 };
             timer.Tick += (s, e) =>
             {
-                foreach (Form box in Application.OpenForms.Cast<Form>().Where(f => f.GetType().Name == "MessageBoxForm").ToList())
+                foreach (Form aperta in Application.OpenForms.Cast<Form>().Where(f => f.Visible && !viste.Contains(f)).ToList())
                 {
-                    messaggi.Add((string)box.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box));
-                    box.Close();
+                    viste.Add(aperta);
+                    if (aperta.GetType().Name == "MessageBoxForm")
+                    {
+                        messaggi.Add((string)aperta.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(aperta));
+                        aperta.Close();
+                    }
+                    else if (dialogo != null)
+                    {
+                        timer.Stop();
+                        dialogo(aperta);
+                        timer.Start();
+                    }
+                    else
+                    {
+                        messaggi.Add(aperta.Text);
+                        aperta.Close();
+                    }
                 }
             };
             timer.Start();
