@@ -153,7 +153,7 @@ namespace SqlServer
         Tokens Call(Reader rpc)
         {
             var tokens = new Tokens();
-            rpc.Skip(rpc.Int());
+            rpc.Skip(rpc.Int() - 4); // ALL_HEADERS, whose total length counts itself
             int nameLength = rpc.UShort();
             string procedure = Regex.Replace(nameLength == 0xFFFF ? "#" + rpc.UShort() : rpc.Chars(nameLength), @"^(\[?dbo\]?\.)?\[?(.*?)\]?$", "$2");
             rpc.UShort();
@@ -251,7 +251,7 @@ namespace SqlServer
             public Reader(byte[] data) { this.data = data; }
 
             public bool End { get { return position >= data.Length; } }
-            public void Skip(int count) { position += count - 4; }
+            public void Skip(int count) { position += count; }
             public byte Byte() { return data[position++]; }
             public int UShort() { position += 2; return BitConverter.ToUInt16(data, position - 2); }
             public int Int() { position += 4; return BitConverter.ToInt32(data, position - 4); }

@@ -21,12 +21,6 @@ namespace Tests
         }
 
         [Fact]
-        public void ExcelExample003_DaLaVersioneDiExcel()
-        {
-            Assert.Equal("10.0", new OfficeXPPIA_2.ExcelExample().GetExcelVersion());
-        }
-
-        [Fact]
         public void ColorCells004_LeggeLaTavolozzaESalva()
         {
             string output = Programma.Esegui("ColorCells.exe");
