@@ -56,7 +56,7 @@ class Test
 				   q = int.Parse(Console.ReadLine());
 				   if (q<=0) Console.WriteLine("Introdurre un valore maggiore di zero.");
 			   }
-			   catch(FormatException)
+			   catch(Exception e) when (e is FormatException || e is OverflowException)
 			   {
 				   Console.WriteLine("Valore non valido...");
 			   }
@@ -67,8 +67,9 @@ class Test
         {
             Console.Write("Vuoi aggiungere uno studente (s/n)? ");
             string r=Console.ReadLine();
-            // Only exact lowercase "s" or "n" counts; any other reply asks again.
-            if (r=="n") return;
+            // Only exact lowercase "s" or "n" counts; any other reply asks again. The end of the
+            // input ends the program like "n".
+            if (r=="n" || r==null) return;
             if (r=="s")
             {
                 Console.Write("Nome: ");
