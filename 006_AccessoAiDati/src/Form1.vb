@@ -53,10 +53,13 @@ Partial Public Class Form1
         ' Set after ApriConnessione, since it replaces ObjConnection; assigning earlier would bind
         ' the old object.
         comando.Connection = ObjConnection
-        'Eseguiamo la query
-        comando.ExecuteNonQuery()
-        'Chiudiamo la connessione
-        Call ChiudiConnessione()
+        Try
+            'Eseguiamo la query
+            comando.ExecuteNonQuery()
+        Finally
+            'Chiudiamo la connessione, anche se la query fallisce
+            Call ChiudiConnessione()
+        End Try
         ' The row count from ExecuteNonQuery is ignored, so this message appears even when no row
         ' matched.
         MessageBox.Show("Modifica effettuata")
@@ -72,10 +75,13 @@ Partial Public Class Form1
         'Apriamo la connessione al db
         Call ApriConnessione()
         comando.Connection = ObjConnection
-        'Eseguiamo la query
-        comando.ExecuteNonQuery()
-        'Chiudiamo la connessione
-        Call ChiudiConnessione()
+        Try
+            'Eseguiamo la query
+            comando.ExecuteNonQuery()
+        Finally
+            'Chiudiamo la connessione, anche se la query fallisce
+            Call ChiudiConnessione()
+        End Try
         MessageBox.Show("Cancellazione effettuata")
     End Sub
 
@@ -89,10 +95,13 @@ Partial Public Class Form1
         'Apriamo la connessione al db
         Call ApriConnessione()
         comando.Connection = ObjConnection
-        'Eseguiamo la query
-        comando.ExecuteNonQuery()
-        'Chiudiamo la connessione
-        Call ChiudiConnessione()
+        Try
+            'Eseguiamo la query
+            comando.ExecuteNonQuery()
+        Finally
+            'Chiudiamo la connessione, anche se la query fallisce
+            Call ChiudiConnessione()
+        End Try
         MessageBox.Show("Inserimento effettuato")
     End Sub
 End Class
