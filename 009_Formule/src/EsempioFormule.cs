@@ -36,7 +36,7 @@ namespace Formule
                 // Excel collections are 1-based, so Sheets[1] is the first sheet and Cells[r, 1]
                 // is column A.
                 R = (Excel.Range)((Excel.Worksheet)wb.Sheets[1]).Cells[r, 1]; //la colonna qui è unica, !! ci va una locazione relativa
-                R.Formula = "=CASUALE()";
+                R.Formula = "=RAND()";
             }
         }
 
@@ -46,13 +46,13 @@ namespace Formule
             R.Value2 = "Somma";
 
             R = (Excel.Range)((Excel.Worksheet)wb.Sheets[1]).Cells[2, 3];
-            R.Formula = "=SOMMA(A1;A9)";
+            R.Formula = "=SUM(A1:A9)";
 
             R = (Excel.Range)((Excel.Worksheet)wb.Sheets[1]).Cells[1, 4];
             R.Value2 = "Media";
 
             R = (Excel.Range)((Excel.Worksheet)wb.Sheets[1]).Cells[2, 4];
-            R.Formula = "=Media(A1;A9)";
+            R.Formula = "=AVERAGE(A1:A9)";
         }
 
         public void AddGrafico(Excel.XlChartType type)

@@ -36,10 +36,10 @@ namespace Tests
         public void Formule009_FormuleETreGrafici()
         {
             string output = Programma.Esegui("Formule.exe");
-            Assert.Contains("Excel: Foglio1!A9 formula =CASUALE()", output);
+            Assert.Contains("Excel: Foglio1!A9 formula =RAND()", output);
             Assert.Contains("Excel: Foglio1!C1 = Somma", output);
-            Assert.Contains("Excel: Foglio1!C2 formula =SOMMA(A1;A9)", output);
-            Assert.Contains("Excel: Foglio1!D2 formula =Media(A1;A9)", output);
+            Assert.Contains("Excel: Foglio1!C2 formula =SUM(A1:A9)", output);
+            Assert.Contains("Excel: Foglio1!D2 formula =AVERAGE(A1:A9)", output);
             Assert.Contains("Nome: xlPie", output);
             foreach (string tipo in new[] { "xl3DLine", "xl3DArea", "xlPie" })
             {
