@@ -201,15 +201,19 @@ namespace PowerPointCs
 
 		private void btSlideNuova_Click(object sender, System.EventArgs e)
 		{
-			int slidecount = pp.Presentations[1].Slides.Count;
-			slide = pp.Presentations[1].Slides.Add(slidecount + 1, PP.PpSlideLayout.ppLayoutBlank);
-			cboSlides.Items.Add( slide );
-			cboSlides.SelectedIndex = 0;
+			if( pp != null && pp.Presentations.Count > 0 )
+			{
+				int slidecount = pp.Presentations[1].Slides.Count;
+				slide = pp.Presentations[1].Slides.Add(slidecount + 1, PP.PpSlideLayout.ppLayoutBlank);
+				cboSlides.Items.Add( slide );
+				cboSlides.SelectedIndex = 0;
+			}
 		}
 
 		private void btBG_Click(object sender, System.EventArgs e)
 		{
 			slide = (Microsoft.Office.Interop.PowerPoint.Slide) cboSlides.SelectedItem; 
+			if( slide == null ) return;
 			PP.Shape shape  = slide.Shapes.AddShape( Core.MsoAutoShapeType.msoShapeRectangle, 50, 0, 100, 100);
 			PP.Shape shape1 = slide.Shapes.AddShape( Core.MsoAutoShapeType.msoShapeRightTriangle, 100, 150, 100, 100);
 			PP.Shape shape2 = slide.Shapes.AddShape( Core.MsoAutoShapeType.msoShapeCube     , 150, 300, 100, 100);
@@ -224,7 +228,8 @@ namespace PowerPointCs
 		}
 		private void btRun_Click(object sender, System.EventArgs e)
 		{
-			pp.Presentations[1].SlideShowSettings.Run();
+			if( pp != null && pp.Presentations.Count > 0 )
+				pp.Presentations[1].SlideShowSettings.Run();
 		}
 
 	}

@@ -84,8 +84,13 @@ namespace Tests
                 form.Show();
                 string output = Finestre.Console(() =>
                 {
+                    // Before PowerPoint, a presentation or a slide these buttons do nothing.
+                    foreach (string presto in new[] { "Aggiungi Slide", "<-Esempio", "Run" })
+                        Finestre.Clicca(form, presto);
                     Finestre.Clicca(form, "Apri Powerpoint");
                     Finestre.Clicca(form, "Apri Powerpoint");
+                    Finestre.Clicca(form, "Aggiungi Slide");
+                    Finestre.Clicca(form, "Run");
                     Finestre.Clicca(form, "Nuova presentazione");
                     Finestre.Clicca(form, "Aggiungi Slide");
                     Finestre.Clicca(form, "Aggiungi Slide");
