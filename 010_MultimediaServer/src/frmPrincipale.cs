@@ -23,8 +23,9 @@ namespace MultimediaServer
 			// reads DBSetting.StringaDiConnessione in its constructor.
 			DBSetting.Provider="dbserver.example";
 			DBSetting.DataBase="MultimediaStorage";
-			DBSetting.UserId="sa";
-			DBSetting.Password="<password>";
+			// The login comes from the program's configuration file, not from its code.
+			DBSetting.UserId=System.Configuration.ConfigurationManager.AppSettings["UserId"];
+			DBSetting.Password=System.Configuration.ConfigurationManager.AppSettings["Password"];
 		}
 
 		protected override void Dispose( bool disposing )
