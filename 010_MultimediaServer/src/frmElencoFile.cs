@@ -130,6 +130,7 @@ namespace MultimediaServer
 			catch(Exception ex)
 			{
 				msgErr = "\nErrore: " + ex.Message;
+				MessageBox.Show(msgErr);
 				retValue = false;
 			}
 			finally

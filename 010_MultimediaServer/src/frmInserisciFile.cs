@@ -176,7 +176,7 @@ namespace MultimediaServer
 		private static byte[] GetMediaFile(string filePath)
 		{
 			// Reads the whole file into memory in one call. If the path is missing or unreadable
-			// the constructor throws, and nothing here catches it.
+			// the constructor throws, and the callers show why.
 			FileStream fStream = new FileStream(filePath, FileMode.Open, FileAccess.Read);
 			BinaryReader binReader = new BinaryReader(fStream);
 			byte[] mediaArr = binReader.ReadBytes((int)fStream.Length);
@@ -186,13 +186,15 @@ namespace MultimediaServer
 		}
 
 		/// <summary>
-		/// Exact, case-sensitive match on the extension without its dot. "jpg" counts as an image,
-		/// but "JPG" or "png" does not and goes in as text.
+		/// Match on the extension without its dot, in any case: "jpg", "JPG" and "png" count as
+		/// images.
 		/// </summary>
 		private bool isImageFile(string tipoFile)
 		{
 			bool retValue = false;
+			tipoFile = tipoFile.ToLowerInvariant();
 			if(tipoFile.CompareTo("gif")==0
+				||tipoFile.CompareTo("png")==0
 				||tipoFile.CompareTo("jpeg")==0
 				||tipoFile.CompareTo("tiff")==0
 				||tipoFile.CompareTo("jpg")==0
@@ -250,7 +252,16 @@ namespace MultimediaServer
 		{
 			// quale tipo di contenuto?
 			bool isImage = isImageFile(this.txtTipoFile.Text);
-			byte[] bMedia = GetMediaFile(this.txtPathFile.Text);
+			byte[] bMedia;
+			try
+			{
+				bMedia = GetMediaFile(this.txtPathFile.Text);
+			}
+			catch(Exception ex)
+			{
+				MessageBox.Show("Errore imprevisto durante la lettura del file.\nErrore: "+ex.Message);
+				return;
+			}
 			// costruisce la query con parametri
 			string paramQuery = "INSERT INTO FILES(NOME_FILE,PATH,TIPO_FILE";
 			// se l'oggetto è un immagine salva il campo nella colonna BINARY_CODE_IMG
@@ -303,7 +314,16 @@ namespace MultimediaServer
 		{
 			// quale tipo di contenuto?
 			bool isImage = isImageFile(this.txtTipoFile.Text);
-			byte[] bMedia = GetMediaFile(this.txtPathFile.Text);
+			byte[] bMedia;
+			try
+			{
+				bMedia = GetMediaFile(this.txtPathFile.Text);
+			}
+			catch(Exception eX)
+			{
+				MessageBox.Show("Errore imprevisto durante la lettura del File.\nErrore: "+eX.Message);
+				return;
+			}
 			string msg="";
 
 			// Componenti che ho in input per la stored procedure: 
@@ -344,8 +364,6 @@ namespace MultimediaServer
 			{
 				this.m_connessione.Open();
 				sqlCommand.ExecuteNonQuery();
-				// notifica il successo dell'operazione
-				MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 				ok = true;
 			}
 			catch(Exception eX)
@@ -372,6 +390,9 @@ namespace MultimediaServer
 					msg = (string)sqlCommand.Parameters["@p_stringaErrore"].Value;
 					MessageBox.Show(msg);
 				}
+				else
+					// notifica il successo dell'operazione
+					MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 			}
 			catch(Exception eX)
 			{

@@ -200,8 +200,6 @@ namespace MultimediaServer
 			{
 				this.m_connessione.Open();
 				sqlCommand.ExecuteNonQuery();
-				// notifica il successo dell'operazione
-				MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 				ok = true;
 			}
 			catch(Exception eX)
@@ -232,6 +230,8 @@ namespace MultimediaServer
 			else
 			{
 				int palm = (int)sqlCommand.Parameters["@p_codPalmare"].Value;
+				// notifica il successo dell'operazione
+				MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 			}
 			
 

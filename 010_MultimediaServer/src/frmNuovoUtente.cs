@@ -251,7 +251,6 @@ namespace MultimediaServer
 				{
 					m_connessione.Open();
 					comando.ExecuteNonQuery();
-					MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 					ok=true;
 				}
 				catch(Exception ex)
@@ -287,6 +286,7 @@ namespace MultimediaServer
 					// Stores the code of the new user for the device screen.
 					m_codUtente=(int)comando.Parameters["@p_codUtente"].Value;
 					m_statoForm=STATI.SALVATO;
+					MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 				}
 			}
 		}

@@ -88,7 +88,7 @@ namespace Tests
             {
                 Assert.Equal(new[] { "E' necessario inserire un utente prima di associarvi un palmare!" }, Finestre.Clicca(primo, "Associa Palmare"));
                 Assert.Equal(new[] { Salvato }, Finestre.Clicca(primo, "Salva"));
-                Assert.Equal(new[] { Salvato, "Lo User ID " + codice + " è già utilizzato" }, Finestre.Clicca(secondo, "Salva"));
+                Assert.Equal(new[] { "Lo User ID " + codice + " è già utilizzato" }, Finestre.Clicca(secondo, "Salva"));
                 Assert.Equal(new[] { "E' necessario inserire un utente prima di associarvi un palmare!" }, Finestre.Clicca(secondo, "Associa Palmare"));
             }
         }
@@ -118,6 +118,7 @@ namespace Tests
             using (var form = new frmInserisciFile())
             {
                 form.Show();
+                Assert.StartsWith("Errore imprevisto durante la lettura del File.", Assert.Single(Finestre.Clicca(form, "Salva")));
                 Assert.Equal(new[] { Salvato }, Inserisci(form, immagine));
                 Assert.Equal("foto." + codice + ".jpg", Finestre.Accanto(form, "Nome File").Text);
                 Assert.Equal("jpg", Finestre.Accanto(form, "Tipo File").Text);
@@ -128,7 +129,7 @@ namespace Tests
                 Assert.Equal(new object[] { "txt", DBNull.Value, "Un file di testo più lungo di sedici caratteri" },
                     Riga("SELECT TIPO_FILE, BINARY_CODE_IMG, BINARY_CODE_FILE FROM FILES WHERE NOME_FILE = @valore", "note" + codice + ".txt"));
 
-                Assert.Equal(new[] { Salvato, "Il file note" + codice + ".txt è già presente" }, Finestre.Clicca(form, "Salva"));
+                Assert.Equal(new[] { "Il file note" + codice + ".txt è già presente" }, Finestre.Clicca(form, "Salva"));
             }
             Directory.Delete(cartella, true);
         }
