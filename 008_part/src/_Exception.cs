@@ -60,6 +60,11 @@ class Test
 			   {
 				   Console.WriteLine("Valore non valido...");
 			   }
+			   catch(ArgumentNullException)
+			   {
+				   // The input ended before a count was given.
+				   return;
+			   }
 		   } while(q<=0);
 
         Aula a=new Aula( q );
