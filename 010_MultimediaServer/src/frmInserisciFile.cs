@@ -176,8 +176,17 @@ namespace MultimediaServer
 		private static byte[] GetMediaFile(string filePath)
 		{
 			// Reads the whole file into memory in one call. If the path is missing or unreadable
-			// the constructor throws, and the callers show why.
-			FileStream fStream = new FileStream(filePath, FileMode.Open, FileAccess.Read);
+			// it says why and gives back null.
+			FileStream fStream;
+			try
+			{
+				fStream = new FileStream(filePath, FileMode.Open, FileAccess.Read);
+			}
+			catch(Exception eX)
+			{
+				MessageBox.Show("Errore imprevisto durante la lettura del File.\nErrore: "+eX.Message);
+				return null;
+			}
 			BinaryReader binReader = new BinaryReader(fStream);
 			byte[] mediaArr = binReader.ReadBytes((int)fStream.Length);
 			binReader.Close();
@@ -252,16 +261,8 @@ namespace MultimediaServer
 		{
 			// quale tipo di contenuto?
 			bool isImage = isImageFile(this.txtTipoFile.Text);
-			byte[] bMedia;
-			try
-			{
-				bMedia = GetMediaFile(this.txtPathFile.Text);
-			}
-			catch(Exception ex)
-			{
-				MessageBox.Show("Errore imprevisto durante la lettura del file.\nErrore: "+ex.Message);
-				return;
-			}
+			byte[] bMedia = GetMediaFile(this.txtPathFile.Text);
+			if(bMedia == null) return;
 			// costruisce la query con parametri
 			string paramQuery = "INSERT INTO FILES(NOME_FILE,PATH,TIPO_FILE";
 			// se l'oggetto è un immagine salva il campo nella colonna BINARY_CODE_IMG
@@ -314,16 +315,8 @@ namespace MultimediaServer
 		{
 			// quale tipo di contenuto?
 			bool isImage = isImageFile(this.txtTipoFile.Text);
-			byte[] bMedia;
-			try
-			{
-				bMedia = GetMediaFile(this.txtPathFile.Text);
-			}
-			catch(Exception eX)
-			{
-				MessageBox.Show("Errore imprevisto durante la lettura del File.\nErrore: "+eX.Message);
-				return;
-			}
+			byte[] bMedia = GetMediaFile(this.txtPathFile.Text);
+			if(bMedia == null) return;
 			string msg="";
 
 			// Componenti che ho in input per la stored procedure: 
