@@ -41,7 +41,7 @@ namespace OfficeXPPIA_2
         public void setCellValue(Excel.Workbook wb, int sheetIndex, string strCell, string val)
         //assegna val a wb[sheetIndex].strCell
         {
-            Excel.Sheets sheets = wb.Sheets; ;
+            Excel.Sheets sheets = wb.Sheets;
 
             // Excel sheet indices start at 1; if the index is past the last sheet, the call does
             // nothing.
