@@ -20,7 +20,6 @@ namespace PowerPointCs
 		private System.Windows.Forms.ComboBox cboSlides;
 		private System.Windows.Forms.Button btBG;
 		private System.Windows.Forms.Button btRun;
-		private object opt;
 
 		private System.ComponentModel.Container components = null;
 
@@ -184,7 +183,7 @@ namespace PowerPointCs
 		{
 			if( pp != null )
 			{	
-				PP.Presentation presentation = pp.Presentations.Add(Core.MsoTriState.msoTrue);
+				pp.Presentations.Add(Core.MsoTriState.msoTrue);
 			}
 		}
 
@@ -194,7 +193,7 @@ namespace PowerPointCs
 			{
 				if( pp.Presentations.Count > 0 )
 				{
-					pp.Presentations[1].SaveAs( (string)this.txtFile.Text, PP.PpSaveAsFileType.ppSaveAsPresentation, Core.MsoTriState.msoTrue);
+					pp.Presentations[1].SaveAs( this.txtFile.Text, PP.PpSaveAsFileType.ppSaveAsPresentation, Core.MsoTriState.msoTrue);
 				}
 			}
 		}
