@@ -18,7 +18,7 @@ namespace MultimediaServer
 		private System.Windows.Forms.Label lblDescrizionePalmare;
 		private System.Windows.Forms.Button btnSalva;
 		private System.Windows.Forms.Button btnAnnulla;
-		private System.Windows.Forms.Label lbDblUserId;
+		private System.Windows.Forms.Label lblDbUserId;
 		private System.Windows.Forms.TextBox txtDbUserId;
 		private System.Windows.Forms.TextBox txtDbPsw;
 		private System.Windows.Forms.Label lblDbPsw;
@@ -76,7 +76,7 @@ namespace MultimediaServer
 			this.btnSalva = new System.Windows.Forms.Button();
 			this.txtDescrizionePalmare = new System.Windows.Forms.TextBox();
 			this.lblDescrizionePalmare = new System.Windows.Forms.Label();
-			this.lbDblUserId = new System.Windows.Forms.Label();
+			this.lblDbUserId = new System.Windows.Forms.Label();
 			this.txtDbUserId = new System.Windows.Forms.TextBox();
 			this.txtDbPsw = new System.Windows.Forms.TextBox();
 			this.lblDbPsw = new System.Windows.Forms.Label();
@@ -107,13 +107,13 @@ namespace MultimediaServer
 			this.lblDescrizionePalmare.TabIndex = 2;
 			this.lblDescrizionePalmare.Text = "Descrizione";
 			// 
-			// lbDblUserId
+			// lblDbUserId
 			// 
-			this.lbDblUserId.Location = new System.Drawing.Point(16, 84);
-			this.lbDblUserId.Name = "lbDblUserId";
-			this.lbDblUserId.Size = new System.Drawing.Size(88, 16);
-			this.lbDblUserId.TabIndex = 3;
-			this.lbDblUserId.Text = "DB User ID";
+			this.lblDbUserId.Location = new System.Drawing.Point(16, 84);
+			this.lblDbUserId.Name = "lblDbUserId";
+			this.lblDbUserId.Size = new System.Drawing.Size(88, 16);
+			this.lblDbUserId.TabIndex = 3;
+			this.lblDbUserId.Text = "DB User ID";
 			// 
 			// txtDbUserId
 			// 
@@ -156,7 +156,7 @@ namespace MultimediaServer
 			this.Controls.Add(this.lblDbPsw);
 			this.Controls.Add(this.txtDbPsw);
 			this.Controls.Add(this.txtDbUserId);
-			this.Controls.Add(this.lbDblUserId);
+			this.Controls.Add(this.lblDbUserId);
 			this.Controls.Add(this.lblDescrizionePalmare);
 			this.Controls.Add(this.txtDescrizionePalmare);
 			this.Controls.Add(this.btnSalva);
@@ -187,7 +187,7 @@ namespace MultimediaServer
 			sqlCommand.Parameters.Add( new SqlParameter("@p_descrizione",SqlDbType.VarChar, 255));
 			sqlCommand.Parameters.Add( new SqlParameter("@p_dbUserId",SqlDbType.VarChar, 50));
 			sqlCommand.Parameters.Add( new SqlParameter("@p_dbPsw",SqlDbType.VarChar, 50));
-			// The new device's code comes back here. It is read only when the return value is 0.
+			// The procedure gives back the new device's code here; this screen does not use it.
 			sqlCommand.Parameters.Add( new SqlParameter("@p_codPalmare",SqlDbType.Int, 4, ParameterDirection.Output, false, ((System.Byte)(0)), ((System.Byte)(0)), "", DataRowVersion.Current, null ));
 			sqlCommand.Connection = m_connessione;
 			sqlCommand.Parameters["@p_CodUtenteFk"].Value = this.m_codUtente;
@@ -229,7 +229,6 @@ namespace MultimediaServer
 			}
 			else
 			{
-				int palm = (int)sqlCommand.Parameters["@p_codPalmare"].Value;
 				// notifica il successo dell'operazione
 				MessageBox.Show("Inserimento del palmare Effettuato con successo!");
 			}

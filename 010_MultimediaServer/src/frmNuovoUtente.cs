@@ -200,7 +200,6 @@ namespace MultimediaServer
 			if(this.STATOFORM == STATI.SALVATO)
 			{
 				frmNuovoPalmare frm=new frmNuovoPalmare();
-				frm=new frmNuovoPalmare();
 				frm.CodUtente=m_codUtente;
 				frm.ShowDialog();
 				frm.Dispose();
