@@ -2,7 +2,6 @@ using System;
 
 namespace Formule
 {
-    using System;
     using Excel = Microsoft.Office.Interop.Excel;
 
     // http://support.microsoft.com/kb/302084/it
@@ -23,7 +22,7 @@ namespace Formule
             // Make Excel visible
             app.Visible = true;
 
-            /// Add a Workbook to Excel.
+            // Add a Workbook to Excel.
             wb = app.Workbooks.Add(optional);
         }
 
