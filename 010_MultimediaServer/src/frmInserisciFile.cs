@@ -285,7 +285,6 @@ namespace MultimediaServer
 			else
 				sqlcmdFile.Parameters.Add("@binaryFile", SqlDbType.Text,bMedia.Length).Value = bMedia;
 
-			bool ok = false;
 			string msg="";
 			try
 			{
@@ -295,7 +294,6 @@ namespace MultimediaServer
 				sqlcmdFile.ExecuteNonQuery();
 				//notifica il successo dell'operazione
 				MessageBox.Show("Inserimento del file Effettuato con successo!");
-				ok=true;
 			}
 			catch(Exception ex) 
 			{
